@@ -1,0 +1,61 @@
+Public Class SearchForData
+    Friend byteArray(0) As Byte
+
+    Private Sub SearchForData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        MKVInfo.hexboxDisplay.SelectionStart = 0
+        MKVInfo.hexboxDisplay.SelectionLength = 0
+    End Sub
+
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+
+        If rbText.Checked AndAlso tbString.Text = "" Then
+            ' None overrides btnOK's OK result and keeps the dialog open; the hex copy below still
+            ' runs.
+            DialogResult = DialogResult.None
+            LogError("Please specify a string to search for")
+        ElseIf rbHex.Checked AndAlso hexBoxEntry.ByteProvider.Length = 0 Then
+            DialogResult = DialogResult.None
+            LogError("One of the two fields must be specified.")
+        End If
+
+        If rbHex.Checked Then
+            Dim dbp As Be.Windows.Forms.DynamicByteProvider
+            ' The cast holds because rbHex_CheckedChanged sets a DynamicByteProvider whenever
+            ' rbHex becomes checked.
+            dbp = CType(hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider)
+            byteArray = dbp.Bytes.ToArray()
+        End If
+
+    End Sub
+
+    Private Sub rbHex_CheckedChanged(sender As Object, e As EventArgs) Handles rbHex.CheckedChanged
+        tbString.Enabled = False
+        hexBoxEntry.Enabled = True
+        hexBoxEntry.ByteProvider = New Be.Windows.Forms.DynamicByteProvider(byteArray)
+        ' Drops the single byte byteArray is declared with, so the entry box starts empty.
+        hexBoxEntry.ByteProvider.DeleteBytes(0, 1)
+        hexBoxEntry.Focus()
+    End Sub
+
+    Private Sub rbText_CheckedChanged(sender As Object, e As EventArgs) Handles rbText.CheckedChanged
+        tbString.Enabled = True
+        hexBoxEntry.Enabled = False
+    End Sub
+
+    Private Sub cbMatchCase_CheckedChanged(sender As Object, e As EventArgs) Handles cbMatchCase.CheckedChanged
+        ' With the same check in cbUnicode_CheckedChanged, Unicode and match case are never left
+        ' ticked together.
+        If cbUnicode.Checked AndAlso cbMatchCase.Checked Then
+            LogError("Case insensitive matching for Unicode not supported.")
+            cbMatchCase.Checked = False
+        End If
+    End Sub
+
+    Private Sub cbUnicode_CheckedChanged(sender As Object, e As EventArgs) Handles cbUnicode.CheckedChanged
+        If cbUnicode.Checked AndAlso cbMatchCase.Checked Then
+            LogError("Case insensitive matching for Unicode not supported.")
+            cbMatchCase.Checked = False
+        End If
+    End Sub
+
+End Class
