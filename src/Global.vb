@@ -356,15 +356,15 @@ Module [Global]
     Friend Function ReadString(ByVal br As BinaryReader, ByVal len As Long) As String
         Dim result(len - 1) As Byte
         ' ReadBytes returns fewer bytes at end of stream, giving a shorter string. ASCII decoding
-        ' turns bytes above 0x7F into "?".
+        ' turns bytes above 0x7F into "?". The zero padding at the end is dropped.
         result = br.ReadBytes(len)
-        Return (New ASCIIEncoding).GetString(result)
+        Return (New ASCIIEncoding).GetString(result).TrimEnd(ChrW(0))
     End Function
 
     Friend Function ReadUTF8(ByVal br As BinaryReader, ByVal len As Long) As String
         Dim result(len - 1) As Byte
         result = br.ReadBytes(len)
-        Return (New UTF8Encoding).GetString(result)
+        Return (New UTF8Encoding).GetString(result).TrimEnd(ChrW(0))
     End Function
 
     Friend Function ReadBinary(ByVal br As BinaryReader, ByVal len As Long) As Byte()

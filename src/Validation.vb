@@ -282,7 +282,7 @@ Public Class Validation
             Exit Sub
         End If
         elName = ElementNameFromNode(tn.Text)
-        If elName = "Info" Then
+        If elName = "SegmentInfo" Then
             foundSegInfo = True
         End If
         If elName = "SeekHead" Then
