@@ -59,7 +59,7 @@ Module [Global]
 	  New DataType("u"c, "unsigned int", AddressOf ReadUint, AddressOf DisplayUint), _
 	  New DataType("i"c, "signed int", AddressOf ReadInt, AddressOf DisplayInt), _
 	  New DataType("s"c, "string", AddressOf ReadString, AddressOf DisplayString), _
-	  New DataType("8"c, "UTF-8 string", AddressOf ReadString, AddressOf DisplayUTF8), _
+	  New DataType("8"c, "UTF-8 string", AddressOf ReadUTF8, AddressOf DisplayUTF8), _
 	  New DataType("b"c, "binary", AddressOf ReadBinary, AddressOf DisplayBinary), _
 	  New DataType("f"c, "float", AddressOf ReadFloat, AddressOf DisplayFloat), _
 	  New DataType("d"c, "date", AddressOf ReadDate, AddressOf DisplayDate)}
@@ -350,6 +350,8 @@ Module [Global]
             Dim Readbyte As Byte = br.ReadByte
             result += Readbyte
         Next
+        ' Extends the sign of a value shorter than 8 bytes, so D8 gives -40.
+        If len > 0 AndAlso len < 8 AndAlso result >= (1L << (8 * len - 1)) Then result -= 1L << (8 * len)
         Return result
     End Function
 

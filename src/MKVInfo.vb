@@ -65,6 +65,7 @@ Public Class MKVInfo
         If displayHex Then mnuDisplayHex.Checked = True
         expandAll = GetBoolFromRegistry("expandAll")
         If expandAll Then mnuExpandAll.Checked = True
+        hexEdit = GetBoolFromRegistry("HexEdit")
 
         fontFamily = GetSetting("Preferences", "FontFamily")
         fontSize = GetSetting("Preferences", "FontSize")
@@ -193,8 +194,8 @@ Public Class MKVInfo
             expandAll = p.cbExpandAll.Checked
 
             tvItems.Font = p.newFont
-            SaveSetting("Preferences", "fontFamily", tvItems.Font.FontFamily.Name)
-            SaveSetting("Preferences", "fontSize", CStr(tvItems.Font.Size))
+            SaveSetting("Preferences", "FontFamily", tvItems.Font.FontFamily.Name)
+            SaveSetting("Preferences", "FontSize", CStr(tvItems.Font.Size))
         End If
     End Sub
 
@@ -320,11 +321,9 @@ Public Class MKVInfo
 
     Private Sub mnuFindNext_Click(sender As Object, e As EventArgs) Handles mnuFindNext.Click
         If Not lastFindDataBytes Is Nothing Then
-            FindBytes(lastFindDataBytes)
-            LogError("End of file.")
+            If FindBytes(lastFindDataBytes) = -1 Then LogError("End of file.")
         ElseIf lastFindDataString <> "" Then
-            FindString(lastFindDataString)
-            LogError("End of file.")
+            If FindString(lastFindDataString) = -1 Then LogError("End of file.")
         Else
             If lastFindByID <> "" Then
                 If Not FindElementByID(tvItems.Nodes, lastFindByID) Then
@@ -415,8 +414,8 @@ Public Class MKVInfo
         fd.Font = tvItems.Font
         If fd.ShowDialog = DialogResult.OK Then
             tvItems.Font = fd.Font
-            SaveSetting("Preferences", "fontFamily", fd.Font.FontFamily.Name)
-            SaveSetting("Preferences", "fontSize", CStr(fd.Font.Size))
+            SaveSetting("Preferences", "FontFamily", fd.Font.FontFamily.Name)
+            SaveSetting("Preferences", "FontSize", CStr(fd.Font.Size))
         End If
     End Sub
 

@@ -713,7 +713,7 @@ Public Class Validation
                 Case "54AA"
                     'Pixel Crop Bottom
                     cropBottom = GetInteger(n.Text)
-                Case "54AB"
+                Case "54BB"
                     'Pixel Crop Top
                     cropTop = GetInteger(n.Text)
                 Case "54CC"
@@ -865,7 +865,8 @@ Public Class Validation
         tnText = tnText.Substring(0, i).Trim
 
         If displayHex Then
-            Long.TryParse(tnText, NumberStyles.HexNumber, Nothing, address)
+            ' The "0X" before the hex digits is dropped, as GetLong does.
+            Long.TryParse(tnText.Substring(2), NumberStyles.HexNumber, Nothing, address)
         Else
             If IsNumeric(tnText) Then
                 address = CLng(tnText)

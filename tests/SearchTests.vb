@@ -95,6 +95,9 @@ Public Class SearchTests
                 Assert.StartsWith("WritingApp @ 255", Ui.Selected())
                 Ui.Click("mnuFindNext_Click")
                 Assert.StartsWith("TagString @ 477", Ui.Selected())
+                Assert.Empty(Ui.Messages)
+                Ui.Click("mnuFindNext_Click")
+                Assert.Equal({"End of file."}, Ui.Messages)
 
                 FindData(
                     Sub(s)
@@ -120,6 +123,7 @@ Public Class SearchTests
                 Assert.StartsWith("Seek @ 63", Ui.Selected())
                 Ui.Click("mnuFindNext_Click")
                 Assert.StartsWith("Seek @ 77", Ui.Selected())
+                Assert.Empty(Ui.Messages)
                 Ui.Click("mnuHexEdit_Click")
             End Sub)
     End Sub

@@ -34,6 +34,12 @@ Public Class ValidateTests
                 Assert.DoesNotContain(lines, Function(l) l.Contains("Invalid node") OrElse l.Contains("mandatory") OrElse
                     l.Contains("No Segment Info") OrElse l.StartsWith("Segment Info was not") OrElse l.Contains("Seek at"))
 
+                ' A file read with Display in Hex on holds its numbers in hex: the same list.
+                Ui.Click("mnuDisplayHex_Click")
+                Ui.OpenCopy("sample.mkv")
+                Dim hexLines = Validate()
+                Ui.Click("mnuDisplayHex_Click")
+                Assert.Equal(lines, hexLines)
             End Sub)
     End Sub
 
@@ -54,6 +60,15 @@ Public Class ValidateTests
                 Assert.Contains("Track 2 referenced in block is not valid.", lines)
                 Assert.Contains("TrackEntry doesn't have mandatory subitem CodecID", lines)
                 Assert.Contains("There were 2 voids for 109 bytes.", lines)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ValidateReportsATopCropWithFreeAspectRatio()
+        Ui.Run(
+            Sub()
+                Ui.OpenCopy("blockgroups.mkv")
+                Assert.Contains("Video track has unconstrained aspect ration and a top crop of 2", Validate())
             End Sub)
     End Sub
 

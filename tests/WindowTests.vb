@@ -35,4 +35,52 @@ Public Class WindowTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PreferencesAndBoundsAreRestoredAtTheNextStart()
+        Ui.Run(
+            Sub()
+                Ui.OpenCopy("sample.mkv")
+                Ui.OnDialog =
+                    Sub(f)
+                        Dim p = CType(f, Preferences)
+                        p.cbHexEdit.Checked = True
+                        p.cbDisplayHex.Checked = True
+                        p.newFont = New Drawing.Font(Drawing.FontFamily.GenericMonospace, 14)
+                        p.btnOK.PerformClick()
+                    End Sub
+                Ui.Click("mnuPreferences_Click")
+                ' Back to the defaults in this window; the saved settings stay.
+                Ui.Click("mnuHexEdit_Click")
+                Ui.Click("mnuDisplayHex_Click")
+                Global.MKVDisplay.Global.hexEdit = False
+
+                Dim w = NewWindow()
+                Assert.True(Global.MKVDisplay.Global.hexEdit)
+                Assert.True(w.mnuDisplayHex.Checked)
+                Assert.Equal(Drawing.FontFamily.GenericMonospace.Name, w.tvItems.Font.FontFamily.Name)
+                Assert.Equal(14.0F, w.tvItems.Font.Size)
+                w.Location = New Drawing.Point(30, 40)
+                w.Size = New Drawing.Size(640, 480)
+                w.Close()
+
+                w = NewWindow()
+                Assert.Equal(New Drawing.Rectangle(30, 40, 640, 480), w.Bounds)
+                w.Close()
+                Global.MKVDisplay.Global.hexEdit = False
+                Global.MKVDisplay.Global.displayHex = False
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A second main window, as the next start makes it; Load fills the shared tables again.
+    ''' </summary>
+    Private Shared Function NewWindow() As MKVInfo
+        GenCode.MKVItems.Clear()
+        Global.MKVDisplay.Global.NameToID.Clear()
+        Global.MKVDisplay.Global.mandatoryItemsHash.Clear()
+        Dim w As New MKVInfo()
+        w.Show()
+        Return w
+    End Function
+
 End Class
