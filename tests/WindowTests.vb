@@ -83,4 +83,12 @@ Public Class WindowTests
         Return w
     End Function
 
+    <Fact>
+    Public Sub HelpFileIsBuiltBesideTheProgram()
+        Dim dir = Ui.Folder
+        Assert.True(File.Exists(Path.Combine(dir, "MKVDisplay.exe")))
+        Dim chm = Path.Combine(dir, "mkvdisplay.chm")
+        Assert.Equal("ITSF", Text.Encoding.ASCII.GetString(File.ReadAllBytes(chm), 0, 4))
+    End Sub
+
 End Class
