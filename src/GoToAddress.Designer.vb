@@ -50,7 +50,6 @@ Partial Class GoToAddress
         '
         'btnGo
         '
-        Me.btnGo.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnGo.Font = New System.Drawing.Font("Microsoft Sans Serif", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.btnGo.Location = New System.Drawing.Point(43, 65)
         Me.btnGo.Name = "btnGo"

@@ -11,8 +11,8 @@ Public Class GoToAddress
 
         If tbAddress.Text = "" Then
             LogError("Please enter an " & type & ".")
-            ' btnGo carries DialogResult OK, so resetting to None keeps the dialog open for
-            ' correction.
+            ' DialogResult becomes OK only at the end, once the checks pass, so the dialog stays
+            ' open for correction.
             Me.DialogResult = Windows.Forms.DialogResult.None
             Exit Sub
         End If
@@ -42,5 +42,6 @@ Public Class GoToAddress
 
         End If
 
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 End Class

@@ -212,6 +212,7 @@ Public Class MKVInfo
                 LogError("Could not find an Element containing address " & gta.addr)
             End If
         End If
+        gta.Dispose()
     End Sub
 
     Private Sub mnuFindElementByName_Click(sender As Object, e As EventArgs) Handles mnuFindElementByName.Click
@@ -233,6 +234,7 @@ Public Class MKVInfo
             ' An empty ID is treated as an unknown name.
             If lastFindByID = "" Then
                 LogError(gta.tbAddress.Text & " is not a valid element name.")
+                gta.Dispose()
                 Exit Sub
             End If
             If Not FindElementByID(tvItems.Nodes, lastFindByID) Then
@@ -243,6 +245,7 @@ Public Class MKVInfo
                 foundFindNextStartingNode = False
             End If
         End If
+        gta.Dispose()
     End Sub
 
     Private Sub mnuFindElementByID_Click(sender As Object, e As EventArgs) Handles mnuFindElementByID.Click
@@ -264,6 +267,7 @@ Public Class MKVInfo
                 foundFindNextStartingNode = False
             End If
         End If
+        gta.Dispose()
     End Sub
 
     Private Sub mnuFindData_Click(sender As Object, e As EventArgs) Handles mnuFindData.Click
@@ -317,6 +321,7 @@ Public Class MKVInfo
             tmrSearch.Stop()
             mnuFindNext.Enabled = True
         End If
+        sfd.Dispose()
     End Sub
 
     Private Sub mnuFindNext_Click(sender As Object, e As EventArgs) Handles mnuFindNext.Click

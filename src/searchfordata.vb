@@ -9,13 +9,15 @@ Public Class SearchForData
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
         If rbText.Checked AndAlso tbString.Text = "" Then
-            ' None overrides btnOK's OK result and keeps the dialog open; the hex copy below still
-            ' runs.
+            ' DialogResult becomes OK only once the checks pass, so the dialog stays open; the hex
+            ' copy below still runs.
             DialogResult = DialogResult.None
             LogError("Please specify a string to search for")
         ElseIf rbHex.Checked AndAlso hexBoxEntry.ByteProvider.Length = 0 Then
             DialogResult = DialogResult.None
             LogError("One of the two fields must be specified.")
+        Else
+            DialogResult = DialogResult.OK
         End If
 
         If rbHex.Checked Then

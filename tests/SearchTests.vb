@@ -22,11 +22,21 @@ Public Class SearchTests
                     Sub(f)
                         Dim g = CType(f, GoToAddress)
                         g.btnGo.PerformClick()
-                        g.tbAddress.Text = "0xZZ"
-                        g.btnGo.PerformClick()
-                        stillOpen = g.Visible AndAlso g.DialogResult = DialogResult.None
-                        g.tbAddress.Text = "0x1E"
-                        g.btnGo.PerformClick()
+                        ' Looked at once the dialog's own loop has taken the click's result.
+                        g.BeginInvoke(
+                            Sub()
+                                stillOpen = g.Visible
+                                If Not stillOpen Then Return
+                                g.tbAddress.Text = "0xZZ"
+                                g.btnGo.PerformClick()
+                                g.BeginInvoke(
+                                    Sub()
+                                        stillOpen = g.Visible
+                                        If Not stillOpen Then Return
+                                        g.tbAddress.Text = "0x1E"
+                                        g.btnGo.PerformClick()
+                                    End Sub)
+                            End Sub)
                     End Sub
                 Ui.Click("mnuGoToAddress_Click")
                 Assert.True(stillOpen)
@@ -115,16 +125,57 @@ Public Class SearchTests
             Sub()
                 Ui.OpenCopy("sample.mkv")
                 Ui.Messages.Clear()
-                FindData(
-                    Sub(s)
+                Dim stillOpen As Boolean
+                Ui.OnDialog =
+                    Sub(f)
+                        Dim s = CType(f, SearchForData)
                         s.rbHex.Checked = True
-                        CType(s.hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider).Bytes.AddRange({&H4D, &HBB})
-                    End Sub)
+                        s.btnOK.PerformClick()
+                        s.BeginInvoke(
+                            Sub()
+                                stillOpen = s.Visible
+                                If Not stillOpen Then Return
+                                CType(s.hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider).Bytes.AddRange({&H4D, &HBB})
+                                s.btnOK.PerformClick()
+                            End Sub)
+                    End Sub
+                Ui.Click("mnuFindData_Click")
+                Assert.True(stillOpen)
                 Assert.StartsWith("Seek @ 63", Ui.Selected())
                 Ui.Click("mnuFindNext_Click")
                 Assert.StartsWith("Seek @ 77", Ui.Selected())
-                Assert.Empty(Ui.Messages)
+                Assert.Equal({"One of the two fields must be specified."}, Ui.Messages)
                 Ui.Click("mnuHexEdit_Click")
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ADialogLetGoAfterAMessageDoesNotTakeTheProgramDown()
+        Ui.Run(
+            Sub()
+                Ui.OpenCopy("sample.mkv")
+                Ui.Messages.Clear()
+                For i = 1 To 8
+                    Ui.OnDialog =
+                        Sub(f)
+                            Dim g = CType(f, GoToAddress)
+                            g.btnGo.PerformClick()
+                            g.BeginInvoke(Sub() If g.Visible Then g.btnCancel.PerformClick())
+                        End Sub
+                    Ui.Click("mnuGoToAddress_Click")
+                Next
+                Assert.Equal(8, Ui.Messages.Count)
+            End Sub)
+        ' Finalizing an undisposed dialog that owned a message box kills Mono's finalizer thread.
+        For i = 1 To 3
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+        Next
+        Ui.Run(
+            Sub()
+                Enter("0x17")
+                Ui.Click("mnuGoToAddress_Click")
+                Assert.StartsWith("DocType @ 21", Ui.Selected())
             End Sub)
     End Sub
 

@@ -34,14 +34,8 @@ Public Module Ui
         Try
             Main.Invoke(action)
         Finally
-            ' The dialogs the job closed are disposed now rather than by finalizers at exit.
-            Main.Invoke(
-                Sub()
-                    For Each f In handled.Where(Function(d) Not d.Visible).ToList()
-                        f.Dispose()
-                        handled.Remove(f)
-                    Next
-                End Sub)
+            ' The dialogs the job closed are let go, as the program lets them go.
+            Main.Invoke(Sub() handled.RemoveWhere(Function(d) Not d.Visible))
         End Try
     End Sub
 
@@ -72,7 +66,9 @@ Public Module Ui
             handled.Add(f)
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.DialogResult = Answer
+                ' Its button is clicked as a user clicks it: setting the box's DialogResult directly hides
+                ' how Mono then treats the dialog that owns the box.
+                f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = Answer.ToString()).PerformClick()
             ElseIf OnDialog IsNot Nothing Then
                 Dim handler = OnDialog
                 OnDialog = Nothing
