@@ -2,13 +2,41 @@ Imports MKVDisplay
 
 Public Class SearchTests
 
-    Friend Shared Sub Enter(text As String)
-        Ui.OnDialog =
-            Sub(f)
-                Dim g = CType(f, GoToAddress)
-                g.tbAddress.Text = text
-                g.btnGo.PerformClick()
+    ''' <summary>
+    ''' Whether the dialog was still shown when the last ClickThen looked.
+    ''' </summary>
+    Private Shared stillOpen As Boolean
+
+    ''' <summary>
+    ''' Clicks button, then looks once the dialog's own loop has taken the click's result, and runs
+    ''' [next] if the dialog is still shown.
+    ''' </summary>
+    Private Shared Sub ClickThen(button As Button, [next] As Action)
+        Dim f = button.FindForm()
+        stillOpen = False
+        button.PerformClick()
+        ' Mono runs a BeginInvoke callback while its loop waits for a message, before the loop looks
+        ' whether its form is closing; a timer tick is such a message, so the look follows it.
+        Dim t As New Timer With {.Interval = 1}
+        AddHandler t.Tick,
+            Sub()
+                t.Dispose()
+                f.BeginInvoke(
+                    Sub()
+                        stillOpen = f.Visible
+                        If stillOpen Then [next]()
+                    End Sub)
             End Sub
+        t.Start()
+    End Sub
+
+    Friend Shared Sub Enter(text As String)
+        Ui.OnDialog = Sub(f) Enter(CType(f, GoToAddress), text)
+    End Sub
+
+    Private Shared Sub Enter(g As GoToAddress, text As String)
+        g.tbAddress.Text = text
+        g.btnGo.PerformClick()
     End Sub
 
     <Fact>
@@ -17,25 +45,13 @@ Public Class SearchTests
             Sub()
                 Ui.OpenCopy("sample.mkv")
                 Ui.Messages.Clear()
-                Dim stillOpen As Boolean
                 Ui.OnDialog =
                     Sub(f)
                         Dim g = CType(f, GoToAddress)
-                        g.btnGo.PerformClick()
-                        ' Looked at once the dialog's own loop has taken the click's result.
-                        g.BeginInvoke(
+                        ClickThen(g.btnGo,
                             Sub()
-                                stillOpen = g.Visible
-                                If Not stillOpen Then Return
                                 g.tbAddress.Text = "0xZZ"
-                                g.btnGo.PerformClick()
-                                g.BeginInvoke(
-                                    Sub()
-                                        stillOpen = g.Visible
-                                        If Not stillOpen Then Return
-                                        g.tbAddress.Text = "0x1E"
-                                        g.btnGo.PerformClick()
-                                    End Sub)
+                                ClickThen(g.btnGo, Sub() Enter(g, "0x1E"))
                             End Sub)
                     End Sub
                 Ui.Click("mnuGoToAddress_Click")
@@ -125,16 +141,12 @@ Public Class SearchTests
             Sub()
                 Ui.OpenCopy("sample.mkv")
                 Ui.Messages.Clear()
-                Dim stillOpen As Boolean
                 Ui.OnDialog =
                     Sub(f)
                         Dim s = CType(f, SearchForData)
                         s.rbHex.Checked = True
-                        s.btnOK.PerformClick()
-                        s.BeginInvoke(
+                        ClickThen(s.btnOK,
                             Sub()
-                                stillOpen = s.Visible
-                                If Not stillOpen Then Return
                                 CType(s.hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider).Bytes.AddRange({&H4D, &HBB})
                                 s.btnOK.PerformClick()
                             End Sub)

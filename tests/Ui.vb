@@ -66,8 +66,7 @@ Public Module Ui
             handled.Add(f)
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                ' Its button is clicked as a user clicks it: setting the box's DialogResult directly hides
-                ' how Mono then treats the dialog that owns the box.
+                ' Answered by a click on its button, as a user answers it.
                 f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = Answer.ToString()).PerformClick()
             ElseIf OnDialog IsNot Nothing Then
                 Dim handler = OnDialog
