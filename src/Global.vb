@@ -405,7 +405,7 @@ Module [Global]
     End Function
 
     Friend Function ReadDate(ByVal br As BinaryReader, ByVal len As Long) As Date
-        Dim temp As Long = ReadUint(br, len)
+        Dim temp As Long = ReadInt(br, len)
         ' The file counts nanoseconds and TimeSpan counts 100 ns ticks. For example,
         ' 86,400,000,000,000 ns is 864,000,000,000 ticks, giving 2001-01-02.
         Return (New Date(2001, 1, 1)).Add(New TimeSpan(CLng(temp / 100)))
@@ -480,15 +480,15 @@ Module [Global]
 
         Dim sLacing() As String = {"no", "Xiph", "EBML", "fixed-size"}
 
-        ' A block starts with the track number as a variable-length integer, then two timecode
-        ' bytes, then a flags byte. f is the byte count of the track number, so it indexes the
+        ' A block starts with the track number as a variable-length integer, then a signed two-byte
+        ' timecode, then a flags byte. f is the byte count of the track number, so it indexes the
         ' timecode. Example: 81 00 64 gives track 1 and timecode 100 / 1000 = 0.1.
         f = GetIntFromBytes(bytes, 0, trackNumber)
-        timecode = ((CInt(bytes(f)) << 8) + bytes(f + 1)) / 1000
+        timecode = ToInt16({bytes(f + 1), bytes(f)}, 0) / 1000
         f += 2
         Dim flags As Integer = bytes(f)
         ' Masking two bits gives 0 to 3, which is always a valid index into sLacing.
-        lacing = (flags And &HC) >> 2
+        lacing = (flags And &H6) >> 1
 
         sb.Append(" (")
         sb.Append("track number " & trackNumber & ", ")
@@ -507,13 +507,13 @@ Module [Global]
         Dim sLacing() As String = {"no", "Xiph", "EBML", "fixed-size"}
 
         f = GetIntFromBytes(bytes, 0, trackNumber)
-        timecode = ((CInt(bytes(f)) << 8) + bytes(f + 1)) / 1000
+        timecode = ToInt16({bytes(f + 1), bytes(f)}, 0) / 1000
         f += 2
         Dim flags As Integer = bytes(f)
 
         ' Bit 0x80 of the flags marks a keyframe.
         If flags And &H80 Then bKey = True
-        lacing = (flags And &HC) >> 2
+        lacing = (flags And &H6) >> 1
 
         sb.Append(" (")
         If bKey Then sb.Append("key, ")

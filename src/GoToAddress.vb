@@ -31,12 +31,10 @@ Public Class GoToAddress
                     Exit Sub
                 End If
             Else
-                If Not (IsNumeric(tbAddress.Text.Trim)) Then
+                If Not (Long.TryParse(tbAddress.Text.Trim, addr)) Then
                     LogError(tbAddress.Text & " is not a valid decimal address.")
                     Me.DialogResult = Windows.Forms.DialogResult.None
                     Exit Sub
-                Else
-                    addr = CLng(tbAddress.Text.Trim)
                 End If
             End If
 

@@ -185,7 +185,7 @@ Public Class MKVInfo
             SaveSetting("Preferences", "expandAll", CStr(p.cbExpandAll.Checked))
             mnuHexEdit.Checked = p.cbHexEdit.Checked
             hexEdit = p.cbHexEdit.Checked
-            If hexEdit Then OpenFileHex(True)
+            If hexEdit AndAlso fileName <> "" Then OpenFileHex(True)
             mnuDisplayHex.Checked = p.cbDisplayHex.Checked
             displayHex = p.cbDisplayHex.Checked
             mnuSkipClusters.Checked = p.cbSkipClusters.Checked
@@ -272,7 +272,7 @@ Public Class MKVInfo
 
     Private Sub mnuFindData_Click(sender As Object, e As EventArgs) Handles mnuFindData.Click
         Dim sfd As New SearchForData()
-        Dim ret As Integer
+        Dim ret As Long
 
         ' Data searches run in the hex box, so the panel is opened first.
         If Not mnuHexEdit.Checked Then mnuHexEdit_Click(Nothing, Nothing)
@@ -478,12 +478,14 @@ Public Class MKVInfo
     End Sub
 
     ''' <summary>
-    ''' With the panel already showing, only the provider is swapped for the current file. Otherwise
+    ''' With the panel already showing, only the provider is swapped for the current file, after
+    ''' CloseFileHex has offered to save the old one's edits and closed it. Otherwise
     ''' openPanel decides whether to show it. Showing it widens the form by the hex box's required
     ''' width plus 5 and records the original widths that CloseFileHex restores.
     ''' </summary>
     Private Sub OpenFileHex(openPanel As Boolean)
         If hexboxDisplay.Visible = True Then
+            CloseFileHex(False)
             FileByteProvider = New Be.Windows.Forms.FileByteProvider(fileName)
             hexboxDisplay.ByteProvider = FileByteProvider
             Exit Sub
@@ -612,8 +614,9 @@ Public Class MKVInfo
     End Function
 
     ''' <summary>
-    ''' Rebuilds each node's text from its name and MKID in the current number format, advancing
-    ''' pbSearch once per node. mnuDisplayHex sets pbSearch.Maximum to totalNodes for this.
+    ''' Rebuilds each node's text from its name and MKID in the current number format, keeping any
+    ''' " = value" part as it was read, and advances pbSearch once per node. mnuDisplayHex sets
+    ''' pbSearch.Maximum to totalNodes for this.
     ''' </summary>
     Private Sub ChangeNumberDisplay(tnc As TreeNodeCollection)
         Dim s As String
@@ -627,7 +630,8 @@ Public Class MKVInfo
             Else
                 s = tn.Text.Substring(0, pos)
                 Dim elemInfo As MKID = CType(tn.Tag, MKID)
-                tn.Text = GetTNText(s, elemInfo)
+                pos = tn.Text.IndexOf(" = ")
+                tn.Text = GetTNText(s, elemInfo) & If(pos = -1, "", tn.Text.Substring(pos))
                 pbSearch.Value += 1
                 ' DoEvents keeps the UI painting and lets a set cancel flag stop the walk.
                 Application.DoEvents()
@@ -637,7 +641,7 @@ Public Class MKVInfo
 
     End Sub
 
-    Private Function FindString(s As String) As Integer
+    Private Function FindString(s As String) As Long
         Dim fo As New Be.Windows.Forms.FindOptions()
         Dim pos As Long
 
@@ -653,10 +657,10 @@ Public Class MKVInfo
                 LogError("Could not find an Element containing address " & pos)
             End If
         End If
-        Return CInt(pos)
+        Return pos
     End Function
 
-    Private Function FindBytes(bytes() As Byte) As Integer
+    Private Function FindBytes(bytes() As Byte) As Long
         Dim fo As New Be.Windows.Forms.FindOptions()
         Dim pos As Long
 
@@ -669,7 +673,7 @@ Public Class MKVInfo
                 LogError("Could not find an Element containing address " & pos)
             End If
         End If
-        Return CInt(pos)
+        Return pos
     End Function
 
     ''' <summary>
@@ -679,7 +683,7 @@ Public Class MKVInfo
     Private Sub CloseFileHex(closePanel As Boolean)
         If Not FileByteProvider Is Nothing Then
             If FileByteProvider.HasChanges() Then
-                If MsgBox(fileName & " has changed.  Save changes?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then FileByteProvider.ApplyChanges()
+                If MsgBox(FileByteProvider.FileName & " has changed.  Save changes?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then FileByteProvider.ApplyChanges()
             End If
             FileByteProvider.Dispose()
             If closePanel Then
@@ -737,7 +741,10 @@ Public Class MKVInfo
         ' Top-level elements are read back to back until the end of the stream. Only ReadContainer
         ' recovers from unknown IDs.
         While br.BaseStream.Position < fileSize
-            If cancel Then Exit Sub
+            If cancel Then
+                br.Close()
+                Exit Sub
+            End If
 
             Dim elemInfo As MKID = GetID(br)
             Dim itemInfo As MKVItem = MKVItems.Item(elemInfo.ID)
@@ -923,7 +930,7 @@ Public Class MKVInfo
     ''' </summary>
     Private Function SearchForGoodLocation(saveLocation As Long, attempt As Integer) As Long
         Dim mid As MKID
-        Dim ret As Integer
+        Dim ret As Long
 
         Do
             Try
@@ -955,7 +962,7 @@ Public Class MKVInfo
             ' dsLen 1 and len 20 ends its header at 105. The seek goes to 124 and the next probe
             ' is at 125.
             br.BaseStream.Seek(mid.len - 1, SeekOrigin.Current)
-            ret = CInt(SearchForGoodLocation(br.BaseStream.Position, attempt + 1))
+            ret = SearchForGoodLocation(br.BaseStream.Position, attempt + 1)
             If ret = -2 Then Return saveLocation
         Loop While ret = -1
         Return saveLocation

@@ -64,8 +64,8 @@ Public Class Validation
     ''' check uses Contains rather than a prefix test. Entries without '*' must match exactly. For
     ''' example, "A_AAC*" accepts "A_AAC/MPEG4/LC".
     ''' </summary>
-    Private videoCodecs As String() = {"V_MS/VFW/FOURCC", "V_UNCOMPRESSE", "V_MPEG4/ISO/*", "V_MPEG*", "V_REAL/*", "V_QUICKTIME", "V_THEORA", "V_PRORES"}
-    Private audioCodecs As String() = {"A_MPEG/*", "A_PCM/*", "A_MPC", "A_AC3*", "A_ALAC", "A_DTS*", "A_VORBIS", "A_FLAC", "A_REAL/*", "A_MS_ACM", "A_AAC*", "A_QUICKTIME*", "A_TTA1", "A_WAVPACK4"}
+    Private videoCodecs As String() = {"V_MS/VFW/FOURCC", "V_UNCOMPRESSED", "V_MPEG4/ISO/*", "V_MPEG*", "V_REAL/*", "V_QUICKTIME", "V_THEORA", "V_PRORES"}
+    Private audioCodecs As String() = {"A_MPEG/*", "A_PCM/*", "A_MPC", "A_AC3*", "A_ALAC", "A_DTS*", "A_VORBIS", "A_FLAC", "A_REAL/*", "A_MS/ACM", "A_AAC*", "A_QUICKTIME*", "A_TTA1", "A_WAVPACK4"}
     Private subtitleCodecs As String() = {"S_TEXT/*", "S_IMAGE/BMP", "S_VOBSUB", "S_KATE"}
     ''' <summary>
     ''' Holds TrackNumber values as boxed Integers. ArrayList.Contains compares with Equals, so
@@ -110,6 +110,30 @@ Public Class Validation
             End Try
 
             btnStartValidation.Text = "Cancel"
+            ' Each run starts from a clean state, so a second Start finds what the first one found.
+            firstNode = True
+            totalVoids = 0
+            numVoids = 0
+            docTypeVersion = Nothing
+            docTypeReadVersion = Nothing
+            SegmentInfoReferenced = False
+            TrackInfoReferenced = False
+            CuesReferenced = False
+            TagsReferenced = False
+            ChaptersReferenced = False
+            AttachmentsReferenced = False
+            SecondaryReferenced = False
+            foundSegInfo = False
+            foundSeekHead = False
+            foundCluster = False
+            attachmentsOffset = 0
+            chaptersOffset = 0
+            cuesOffset = 0
+            seekHeadOffset = 0
+            segmentInfoOffset = 0
+            tagsOffset = 0
+            trackInfoOffset = 0
+            tracks.Clear()
             ' Lets the "Cancel" text paint before the long walk starts.
             Application.DoEvents()
 
@@ -123,6 +147,7 @@ Public Class Validation
                 If cancel Then
                     'Cancel button clicked
                     cancel = False
+                    br.Close()
                     Exit Sub
                 End If
                 CheckNode(n)
@@ -140,8 +165,8 @@ Public Class Validation
 
             ' Compared only when both versions were seen and are nonzero. A -1 from an unparseable
             ' value is still compared.
-            If Not docTypeReadVersion = 0 AndAlso Not docTypeVersion = 0 AndAlso docTypeVersion > docTypeReadVersion Then
-                LogViolation("DocTypeVersion (" & docTypeVersion & ") is greater than DocTypeReadVersion (" & docTypeReadVersion & ")", MsgType.ErrorMsg)
+            If Not docTypeReadVersion = 0 AndAlso Not docTypeVersion = 0 AndAlso docTypeReadVersion > docTypeVersion Then
+                LogViolation("DocTypeReadVersion (" & docTypeReadVersion & ") is greater than DocTypeVersion (" & docTypeVersion & ")", MsgType.ErrorMsg)
             End If
 
             If foundSegInfo = False Then

@@ -10,7 +10,7 @@ Public Class SearchForData
 
         If rbText.Checked AndAlso tbString.Text = "" Then
             ' DialogResult becomes OK only once the checks pass, so the dialog stays open; the hex
-            ' copy below still runs.
+            ' copy below waits for OK too, so byteArray keeps the byte rbHex_CheckedChanged drops.
             DialogResult = DialogResult.None
             LogError("Please specify a string to search for")
         ElseIf rbHex.Checked AndAlso hexBoxEntry.ByteProvider.Length = 0 Then
@@ -20,7 +20,7 @@ Public Class SearchForData
             DialogResult = DialogResult.OK
         End If
 
-        If rbHex.Checked Then
+        If rbHex.Checked AndAlso DialogResult = DialogResult.OK Then
             Dim dbp As Be.Windows.Forms.DynamicByteProvider
             ' The cast holds because rbHex_CheckedChanged sets a DynamicByteProvider whenever
             ' rbHex becomes checked.
@@ -45,18 +45,18 @@ Public Class SearchForData
     End Sub
 
     Private Sub cbMatchCase_CheckedChanged(sender As Object, e As EventArgs) Handles cbMatchCase.CheckedChanged
-        ' With the same check in cbUnicode_CheckedChanged, Unicode and match case are never left
-        ' ticked together.
-        If cbUnicode.Checked AndAlso cbMatchCase.Checked Then
+        ' With the same check in cbUnicode_CheckedChanged, Unicode is never left ticked without
+        ' match case, since a Unicode search matches the bytes exactly.
+        If cbUnicode.Checked AndAlso Not cbMatchCase.Checked Then
             LogError("Case insensitive matching for Unicode not supported.")
-            cbMatchCase.Checked = False
+            cbMatchCase.Checked = True
         End If
     End Sub
 
     Private Sub cbUnicode_CheckedChanged(sender As Object, e As EventArgs) Handles cbUnicode.CheckedChanged
-        If cbUnicode.Checked AndAlso cbMatchCase.Checked Then
+        If cbUnicode.Checked AndAlso Not cbMatchCase.Checked Then
             LogError("Case insensitive matching for Unicode not supported.")
-            cbMatchCase.Checked = False
+            cbMatchCase.Checked = True
         End If
     End Sub
 

@@ -21,7 +21,7 @@ Public Class SearchTests
         AddHandler t.Tick,
             Sub()
                 t.Dispose()
-                f.BeginInvoke(
+                Ui.Later(f,
                     Sub()
                         stillOpen = f.Visible
                         If stillOpen Then [next]()
@@ -147,6 +147,9 @@ Public Class SearchTests
                         s.rbHex.Checked = True
                         ClickThen(s.btnOK,
                             Sub()
+                                ' Text and back to Hex after the refused entry.
+                                s.rbText.Checked = True
+                                s.rbHex.Checked = True
                                 CType(s.hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider).Bytes.AddRange({&H4D, &HBB})
                                 s.btnOK.PerformClick()
                             End Sub)
@@ -158,6 +161,59 @@ Public Class SearchTests
                 Assert.StartsWith("Seek @ 77", Ui.Selected())
                 Assert.Equal({"One of the two fields must be specified."}, Ui.Messages)
                 Ui.Click("mnuHexEdit_Click")
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AFilePastTwoGigabytesIsReadAndSearchedToItsEnd()
+        ' The sample's Tags, Cluster and Cues again after a skipped cluster of 2 GiB (a sparse file),
+        ' with the first TagName's ID made unknown as in UnknownIdBecomesJunkAndParsingGoesOn.
+        Const tags As Long = 2835L + (1L << 31)
+        Dim tail = File.ReadAllBytes(Path.Combine(Ui.Folder, "data", "sample.mkv")).Skip(446).ToArray()
+        tail(22) = &HA4
+        Ui.Run(
+            Sub()
+                Ui.Click("mnuSkipClusters_Click")
+                Ui.Messages.Clear()
+                Ui.Answer = DialogResult.Ignore
+                Dim fn = Ui.OpenCopy("sample.mkv",
+                    Sub(b)
+                        For i = 0 To 6
+                            b(51 - i) = CByte(((tags + tail.Length - 52) >> (8 * i)) And &HFF)
+                        Next
+                    End Sub,
+                    Sub(fs)
+                        fs.Position = fs.Length
+                        fs.Write({&H1F, &H43, &HB6, &H75, 1, 0, 0, 0, &H80, 0, 0, 0}, 0, 12)
+                        fs.Position = tags
+                        fs.Write(tail, 0, tail.Length)
+                    End Sub)
+                Ui.Answer = DialogResult.OK
+                Assert.Equal("Junk @ 2147486504 size(1)", Ui.Node("Junk").Text)
+                Assert.Equal("Cues @ 2147488813 size(47)", Ui.Node("Segment").LastNode.Text)
+
+                ' Find Next from the copied Tags reaches its TagString, as text and as bytes.
+                FindData(Sub(s) s.tbString.Text = "lavf")
+                Enter("2147486483")
+                Ui.Click("mnuGoToAddress_Click")
+                Ui.Click("mnuFindNext_Click")
+                Assert.StartsWith("TagString @ 2147486514", Ui.Selected())
+                FindData(
+                    Sub(s)
+                        s.rbHex.Checked = True
+                        CType(s.hexBoxEntry.ByteProvider, Be.Windows.Forms.DynamicByteProvider).Bytes.AddRange({&H4C, &H61, &H76, &H66})
+                    End Sub)
+                Enter("2147486483")
+                Ui.Click("mnuGoToAddress_Click")
+                Ui.Click("mnuFindNext_Click")
+                Assert.StartsWith("TagString @ 2147486514", Ui.Selected())
+                Assert.Equal({"No record for ID 45A4 at 2147486504"}, Ui.Messages)
+
+                Ui.Click("mnuHexEdit_Click")
+                Ui.Answer = DialogResult.No
+                Ui.Click("mnuSkipClusters_Click")
+                Ui.Answer = DialogResult.OK
+                File.Delete(fn)
             End Sub)
     End Sub
 

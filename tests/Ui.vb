@@ -23,6 +23,10 @@ Public Module Ui
     ''' </summary>
     Public ReadOnly Folder As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
     Friend ReadOnly handled As New HashSet(Of Form)
+    ''' <summary>
+    ''' What a dialog's handler threw; Run throws it once the job is done.
+    ''' </summary>
+    Private failure As Exception
 
     ''' <summary>
     ''' Runs action on the program's thread, starting the program on first use.
@@ -33,7 +37,9 @@ Public Module Ui
         End SyncLock
         Try
             Main.Invoke(action)
+            If failure IsNot Nothing Then Throw failure
         Finally
+            failure = Nothing
             ' The dialogs the job closed are let go, as the program lets them go.
             Main.Invoke(Sub() handled.RemoveWhere(Function(d) Not d.Visible))
         End Try
@@ -72,9 +78,25 @@ Public Module Ui
                 Dim handler = OnDialog
                 OnDialog = Nothing
                 ' Run outside the timer's tick, so that a message box the dialog opens is answered.
-                f.BeginInvoke(Sub() handler(f))
+                Later(f, Sub() handler(f))
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs action later on form's loop. What it throws closes the form, so that the job goes on,
+    ''' and Run throws it.
+    ''' </summary>
+    Public Sub Later(form As Form, action As Action)
+        form.BeginInvoke(
+            Sub()
+                Try
+                    action()
+                Catch ex As Exception
+                    failure = ex
+                    form.Close()
+                End Try
+            End Sub)
     End Sub
 
     ''' <summary>
@@ -94,13 +116,19 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' Opens a copy of a test file through the form's ReadFile, as File > Open does.
+    ''' Opens a copy of a test file through the form's ReadFile, as File > Open does. grow may write
+    ''' past the copy's end before it is opened.
     ''' </summary>
-    Public Function OpenCopy(name As String, Optional patch As Action(Of Byte()) = Nothing) As String
+    Public Function OpenCopy(name As String, Optional patch As Action(Of Byte()) = Nothing, Optional grow As Action(Of FileStream) = Nothing) As String
         Dim bytes = File.ReadAllBytes(Path.Combine(Folder, "data", name))
         If patch IsNot Nothing Then patch(bytes)
         Dim fn = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".mkv")
         File.WriteAllBytes(fn, bytes)
+        If grow IsNot Nothing Then
+            Using fs As New FileStream(fn, FileMode.Open)
+                grow(fs)
+            End Using
+        End If
         MKVDisplay.Global.fileName = fn
         [Call]("ReadFile", fn)
         MKVDisplay.Global.cancel = False

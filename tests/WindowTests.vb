@@ -32,6 +32,16 @@ Public Class WindowTests
                 Assert.False(hb.Visible)
                 Assert.Equal(width, Ui.Main.Width)
                 Assert.Equal("Matroska", Text.Encoding.ASCII.GetString(File.ReadAllBytes(fn), 24, 8))
+
+                ' Another file opened beside unsaved edits: they are offered for saving first.
+                Ui.Click("mnuHexEdit_Click")
+                hb.ByteProvider.WriteByte(24, AscW("N"c))
+                Ui.Answer = DialogResult.Yes
+                Ui.OpenCopy("sample.mkv")
+                Ui.Answer = DialogResult.OK
+                Assert.Equal(fn & " has changed.  Save changes?", Ui.Messages.Last())
+                Assert.Equal("Natroska", Text.Encoding.ASCII.GetString(File.ReadAllBytes(fn), 24, 8))
+                Ui.Click("mnuHexEdit_Click")
             End Sub)
     End Sub
 
@@ -39,7 +49,8 @@ Public Class WindowTests
     Public Sub PreferencesAndBoundsAreRestoredAtTheNextStart()
         Ui.Run(
             Sub()
-                Ui.OpenCopy("sample.mkv")
+                ' Before any file is opened, as at the start.
+                Global.MKVDisplay.Global.fileName = Nothing
                 Ui.OnDialog =
                     Sub(f)
                         Dim p = CType(f, Preferences)
@@ -49,6 +60,10 @@ Public Class WindowTests
                         p.btnOK.PerformClick()
                     End Sub
                 Ui.Click("mnuPreferences_Click")
+                Assert.False(Ui.Main.hexboxDisplay.Visible)
+                ' The hex view opens with the file.
+                Ui.OpenCopy("sample.mkv")
+                Assert.True(Ui.Main.hexboxDisplay.Visible)
                 ' Back to the defaults in this window; the saved settings stay.
                 Ui.Click("mnuHexEdit_Click")
                 Ui.Click("mnuDisplayHex_Click")

@@ -17,6 +17,7 @@ Public Class FileByteProvider
 
     Private Const PageSize As Integer = 4096
     Private _stream As FileStream
+    Private _fileName As String
     Private _length As Long
     Private _changes As New Dictionary(Of Long, Byte)
     Private _page(PageSize - 1) As Byte
@@ -30,7 +31,14 @@ Public Class FileByteProvider
             _stream = New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         End Try
         _length = _stream.Length
+        _fileName = fileName
     End Sub
+
+    Public ReadOnly Property FileName As String
+        Get
+            Return _fileName
+        End Get
+    End Property
 
     Public ReadOnly Property Length As Long Implements IByteProvider.Length
         Get
