@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports System.Text.ASCIIEncoding
 Imports System.BitConverter
 Module [Global]
 
@@ -174,10 +173,8 @@ Module [Global]
 
         Dim i As Integer
         Dim b As Byte
-        Dim offset As Long
 
         Dim startOffset As Long = br.BaseStream.Position
-        offset = startOffset
 
         b = br.ReadByte()
         Dim lenID As Integer = IDLength(b)
@@ -190,11 +187,10 @@ Module [Global]
         Next i
 
         thisElement.ID = thisID
-        thisElement.offset = offset
+        thisElement.offset = startOffset
         ' Always 1 to 4, as decided by IDLength from the first byte.
-        thisElement.IDLen = br.BaseStream.Position - offset
+        thisElement.IDLen = br.BaseStream.Position - startOffset
 
-        offset = br.BaseStream.Position
         thisElement.len = GetDataSize(br, thisElement.dsLen)
         ' On -1 the stream position is not a valid data start, so IDPlusLen keeps the previous
         ' element's value.
@@ -293,10 +289,10 @@ Module [Global]
     ''' </summary>
     Friend Function NumberToByteArray(ByVal num As Long, ByVal len As Integer) As Byte()
         Dim result(len - 1) As Byte
-        Dim num2() As Byte = System.BitConverter.GetBytes(num)
+        Dim littleEndian() As Byte = System.BitConverter.GetBytes(num)
         Dim pos As Integer = 0
         For i As Integer = (len - 1) To 0 Step -1
-            result(pos) = num2(i)
+            result(pos) = littleEndian(i)
             pos += 1
         Next
         Return result
@@ -356,16 +352,14 @@ Module [Global]
     End Function
 
     Friend Function ReadString(ByVal br As BinaryReader, ByVal len As Long) As String
-        Dim result(len - 1) As Byte
         ' ReadBytes returns fewer bytes at end of stream, giving a shorter string. ASCII decoding
         ' turns bytes above 0x7F into "?". The zero padding at the end is dropped.
-        result = br.ReadBytes(len)
+        Dim result() As Byte = br.ReadBytes(len)
         Return (New ASCIIEncoding).GetString(result).TrimEnd(ChrW(0))
     End Function
 
     Friend Function ReadUTF8(ByVal br As BinaryReader, ByVal len As Long) As String
-        Dim result(len - 1) As Byte
-        result = br.ReadBytes(len)
+        Dim result() As Byte = br.ReadBytes(len)
         Return (New UTF8Encoding).GetString(result).TrimEnd(ChrW(0))
     End Function
 
@@ -374,9 +368,9 @@ Module [Global]
     End Function
 
     Friend Function ReadFloat(ByVal br As BinaryReader, ByVal len As Long) As Double
-        Dim b4(3) As Byte
+        Dim b4() As Byte
         Dim b4Reorder(3) As Byte
-        Dim b8(7) As Byte
+        Dim b8() As Byte
         Dim b8Reorder(7) As Byte
 
         ' The file stores floats big-endian and BitConverter uses the host's little-endian order,
@@ -388,7 +382,6 @@ Module [Global]
                 b4Reorder(1) = b4(2)
                 b4Reorder(2) = b4(1)
                 b4Reorder(3) = b4(0)
-                ToSingle(b4Reorder, 0)
                 Return ToSingle(b4Reorder, 0)
             Case Else
                 b8 = br.ReadBytes(8)
