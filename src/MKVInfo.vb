@@ -28,7 +28,7 @@ Public Class MKVInfo
     ''' <summary>
     ''' Starts at -1 so the first percentage computed always differs and is reported.
     ''' </summary>
-    Private lastPercentComplete As Object = -1
+    Private lastPercentComplete As Integer = -1
     Private displayFont As Font
     Private lastFindNode As TreeNode
     Private lastFindByID As String
@@ -36,7 +36,6 @@ Public Class MKVInfo
     Private lastFindMatchCase As Boolean
     Private lastFindDataBytes() As Byte
     Private foundFindNextStartingNode As Boolean
-    Friend mainForm As Form
     Friend FileByteProvider As Be.Windows.Forms.FileByteProvider
     Friend origTvWidth As Integer
     Friend origFormWidth As Integer
@@ -46,7 +45,6 @@ Public Class MKVInfo
         Dim fontFamily As String
         Dim fontSize As String
 
-        mainForm = Me
         BuildMKVItems()
         ' Lookup tables must exist before any file is read or any find-by-name runs.
         For Each mi In mandatoryItems
@@ -70,10 +68,7 @@ Public Class MKVInfo
         fontFamily = GetSetting("Preferences", "FontFamily")
         fontSize = GetSetting("Preferences", "FontSize")
         If fontFamily <> "" AndAlso fontSize <> "" Then
-            Dim f As Font
-
-            f = New Font(fontFamily, CSng(fontSize))
-            tvItems.Font = f
+            tvItems.Font = New Font(fontFamily, CSng(fontSize))
         End If
 
         Dim savedLeft = GetIntFromRegistry("xPos", -1)
@@ -346,9 +341,9 @@ Public Class MKVInfo
             Exit Sub
         End If
 
-        Dim x As New Validation()
+        Dim validationForm As New Validation()
 
-        x.ShowDialog()
+        validationForm.ShowDialog()
     End Sub
 
     Private Sub mnuHexEdit_Click(sender As Object, e As EventArgs) Handles mnuHexEdit.Click
@@ -382,7 +377,7 @@ Public Class MKVInfo
             ' nodes are checked.
             For Each tn As TreeNode In tvItems.Nodes
                 If tn.Text.StartsWith("Segment") Then
-                    Dim clusterNodes = RemoveClusters(tn.Nodes)
+                    Dim clusterNodes = GetClusterNodes(tn.Nodes)
                     For Each clusterTN In clusterNodes
                         tn.Nodes.Remove(clusterTN)
                     Next
@@ -496,9 +491,9 @@ Public Class MKVInfo
         hexboxDisplay.ByteProvider = FileByteProvider
         hexboxDisplay.Visible = True
         origTvWidth = tvItems.Width
-        origFormWidth = mainForm.Width
+        origFormWidth = Me.Width
         tvItems.Anchor = AnchorStyles.Left
-        mainForm.Width = mainForm.Width + hexboxDisplay.RequiredWidth + 5
+        Me.Width = Me.Width + hexboxDisplay.RequiredWidth + 5
         hexboxDisplay.Width = hexboxDisplay.RequiredWidth
         hexboxDisplay.Left = tvItems.Right + 2
         hexboxDisplay.Anchor = AnchorStyles.None
@@ -603,12 +598,12 @@ Public Class MKVInfo
         End If
     End Sub
 
-    Private Function RemoveClusters(tnc As TreeNodeCollection) As List(Of TreeNode)
-        RemoveClusters = New List(Of TreeNode)
+    Private Function GetClusterNodes(tnc As TreeNodeCollection) As List(Of TreeNode)
+        GetClusterNodes = New List(Of TreeNode)
 
         For Each tn As TreeNode In tnc
             If tn IsNot Nothing AndAlso tn.Text.StartsWith("Cluster") Then
-                RemoveClusters.Add(tn)
+                GetClusterNodes.Add(tn)
             End If
         Next
     End Function
@@ -688,7 +683,7 @@ Public Class MKVInfo
             FileByteProvider.Dispose()
             If closePanel Then
                 tvItems.Anchor = AnchorStyles.Left
-                mainForm.Width = origFormWidth
+                Me.Width = origFormWidth
                 tvItems.Width = origTvWidth
                 hexboxDisplay.Visible = False
                 hexboxDisplay.Anchor = AnchorStyles.None
@@ -1031,11 +1026,11 @@ Public Class MKVInfo
     ''' Total size is header plus data. Example: offset 255, len 20, dsLen 1 and IDLen 4 give "name
     ''' @ 255 size(25)" or "name @ 0XFF size(0X19)".
     ''' </summary>
-    Private Function GetTNText(name As String, mki As MKID) As String
+    Private Function GetTNText(name As String, elemInfo As MKID) As String
         If displayHex Then
-            Return name & " @ " & "0X" & Hex(mki.offset) & " size(0X" & Hex(mki.len + mki.dsLen + mki.IDLen) & ")"
+            Return name & " @ " & "0X" & Hex(elemInfo.offset) & " size(0X" & Hex(elemInfo.len + elemInfo.dsLen + elemInfo.IDLen) & ")"
         End If
-        Return name & " @ " & mki.offset.ToString() & " size(" & (mki.len + mki.dsLen + mki.IDLen).ToString() & ")"
+        Return name & " @ " & elemInfo.offset.ToString() & " size(" & (elemInfo.len + elemInfo.dsLen + elemInfo.IDLen).ToString() & ")"
     End Function
 
     ''' <summary>
