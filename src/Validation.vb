@@ -8,8 +8,8 @@ Public Class Validation
     ''' <summary>
     ''' Upper bounds. Header values above these are logged as errors.
     ''' </summary>
-    Const supportedEBMLReadVersion = 2
-    Const supportedEBMLVersion = 2
+    Const supportedDocTypeReadVersion = 2
+    Const supportedDocTypeVersion = 2
     Const maxEBMLMaxIDLength = 4
     Const maxEBMLMaxSize = 8
 
@@ -201,28 +201,28 @@ Public Class Validation
     End Sub
 
     Private Sub btnSave_Click(sender As System.Object, e As System.EventArgs) Handles btnSave.Click
-        Dim [of] As New OpenFileDialog
+        Dim fd As New OpenFileDialog
         Dim sw As StreamWriter
 
         ' CheckFileExists is False so a new log name can be typed. StreamWriter overwrites an
         ' existing file, and each list entry becomes one line.
-        [of].AddExtension = True
-        [of].Multiselect = False
-        [of].CheckFileExists = False
-        [of].Filter = "Validation Log File (*.txt)|*.txt"
-        [of].Title = "Create Validation Log File"
+        fd.AddExtension = True
+        fd.Multiselect = False
+        fd.CheckFileExists = False
+        fd.Filter = "Validation Log File (*.txt)|*.txt"
+        fd.Title = "Create Validation Log File"
 
         If lastDir = "" Then
-            [of].InitialDirectory = Environment.CurrentDirectory
+            fd.InitialDirectory = Environment.CurrentDirectory
         Else
-            [of].InitialDirectory = lastDir
+            fd.InitialDirectory = lastDir
         End If
 
-        If [of].ShowDialog = Windows.Forms.DialogResult.OK Then
+        If fd.ShowDialog = Windows.Forms.DialogResult.OK Then
             Try
-                sw = New StreamWriter([of].FileName)
+                sw = New StreamWriter(fd.FileName)
             Catch ex As Exception
-                LogError("Could not open " & [of].FileName)
+                LogError("Could not open " & fd.FileName)
                 Exit Sub
             End Try
 
@@ -377,13 +377,13 @@ Public Class Validation
         'Also, if the seekpoint points to a location past the end of the file that is an error
 
         Dim sid As String = ""
-        Dim b As MKID
+        Dim elemInfo As MKID
         Dim pLoc As Long
 
         For Each ch As TreeNode In tn.Nodes
             'ch is either a SeekPosition or a SeekID
-            b = ch.Tag
-            Select Case b.ID
+            elemInfo = ch.Tag
+            Select Case elemInfo.ID
                 Case "53AB"
                     'Seek ID
                     Dim j As Integer
@@ -464,7 +464,7 @@ Public Class Validation
                     End If
                 Case Else
                     'Error
-                    LogError("Invalid Element in Seek: " & b.ID)
+                    LogError("Invalid Element in Seek: " & elemInfo.ID)
             End Select
         Next
 
@@ -475,10 +475,10 @@ Public Class Validation
             LogViolation("Seek at  doesn't have a SeekID and a Seekposition", MsgType.ErrorMsg)
         Else
             br.BaseStream.Position = pLoc + segmentOffset
-            b = GetID(br)
-            If b.ID <> sid Then
+            elemInfo = GetID(br)
+            If elemInfo.ID <> sid Then
                 LogViolation("Seek at  points to " & pLoc & "  which should have a " _
-                        & sid & " but actually has a " & b.ID, MsgType.ErrorMsg)
+                        & sid & " but actually has a " & elemInfo.ID, MsgType.ErrorMsg)
             End If
         End If
     End Sub
@@ -566,28 +566,28 @@ Public Class Validation
             LogError(tn.Text & " is an invalid Void node")
             Exit Sub
         End If
-        Dim [rem] As String
+        Dim remainder As String
         Dim voidSize As Long
         If displayHex Then
-            [rem] = tn.Text.Substring(loc + 7)
-            loc = [rem].IndexOf(")")
+            remainder = tn.Text.Substring(loc + 7)
+            loc = remainder.IndexOf(")")
             If loc = -1 Then
                 LogError(tn.Text & " is an invalid Void node")
             Else
-                [rem] = [rem].Substring(0, loc)
-                If Not Long.TryParse([rem], NumberStyles.HexNumber, Nothing, voidSize) Then
+                remainder = remainder.Substring(0, loc)
+                If Not Long.TryParse(remainder, NumberStyles.HexNumber, Nothing, voidSize) Then
                     LogViolation(tn.Text & " has an invalid value for size.", MsgType.ErrorMsg)
                     Exit Sub
                 End If
             End If
         Else
-            [rem] = tn.Text.Substring(loc + 5)
-            loc = [rem].IndexOf(")")
+            remainder = tn.Text.Substring(loc + 5)
+            loc = remainder.IndexOf(")")
             If loc = -1 Then
                 LogError(tn.Text & " is an invalid Void node")
             Else
-                [rem] = [rem].Substring(0, loc)
-                If Not Long.TryParse([rem], voidSize) Then
+                remainder = remainder.Substring(0, loc)
+                If Not Long.TryParse(remainder, voidSize) Then
                     LogViolation(tn.Text & " has an invalid value for size.", MsgType.ErrorMsg)
                     Exit Sub
                 End If
@@ -613,11 +613,11 @@ Public Class Validation
     End Sub
 
     Private Sub ValidateVersion(ByVal tn As TreeNode)
-        docTypeVersion = genericValidateVersion(tn, "DocTypeVersion", supportedEBMLVersion)
+        docTypeVersion = genericValidateVersion(tn, "DocTypeVersion", supportedDocTypeVersion)
     End Sub
 
     Private Sub ValidateReadVersion(ByVal tn As TreeNode)
-        docTypeReadVersion = genericValidateVersion(tn, "DocTypeReadVersion", supportedEBMLReadVersion)
+        docTypeReadVersion = genericValidateVersion(tn, "DocTypeReadVersion", supportedDocTypeReadVersion)
     End Sub
 
     Private Sub ValidateEBMLMaxIDLength(ByVal tn As TreeNode)
@@ -670,27 +670,27 @@ Public Class Validation
     End Sub
 
     Private Sub ValidateBlock(ByVal tn As TreeNode)
-        Dim [rem] As String
+        Dim remainder As String
         Dim i As Integer
         Dim trackNumber As String
         Dim trackNumberInteger As Integer
 
         ' Expects the value to contain "track number N,". The 13 skipped characters are the length
         ' of "track number ". For example, "track number 2, block duration ..." yields "2".
-        [rem] = GetString(tn.Text)
-        i = [rem].IndexOf("track number ")
+        remainder = GetString(tn.Text)
+        i = remainder.IndexOf("track number ")
         If i = -1 Then
             LogError("Invalid string for block: " & tn.Text)
             Exit Sub
         End If
-        [rem] = [rem].Substring(i + 13)
-        i = [rem].IndexOf(",")
+        remainder = remainder.Substring(i + 13)
+        i = remainder.IndexOf(",")
         'Getting string like "1 block duration . . .
         If i = -1 Then
             LogError("Invalid string for block: " & tn.Text)
             Exit Sub
         End If
-        trackNumber = [rem].Substring(0, i)
+        trackNumber = remainder.Substring(0, i)
         If Not IsNumeric(trackNumber) Then
             LogError("Invalid string for block: " & tn.Text)
             Exit Sub
@@ -707,16 +707,14 @@ Public Class Validation
     ''' </summary>
     Private Sub ValidateVideo(ByVal tn As TreeNode)
         Dim vidDisplayUnit, displayWidth As Integer
-        Dim vidDisplayHeight, pixelWidth As Integer
-        Dim pixelHeight, cropBottom, cropTop, cropLeft, cropRight As Integer
+        Dim vidDisplayHeight, aspectRatioType As Integer
+        Dim cropBottom, cropTop, cropLeft, cropRight As Integer
         Dim i As Integer
-        Dim mki As MKID
-        Dim s As String
+        Dim elemInfo As MKID
 
         For Each n As TreeNode In tn.Nodes
-            mki = n.Tag
-            s = mki.ID
-            Select Case s
+            elemInfo = n.Tag
+            Select Case elemInfo.ID
                 Case "B0"
                     'Pixel Width
                     i = GetInteger(n.Text)
@@ -734,7 +732,7 @@ Public Class Validation
                     vidDisplayUnit = GetInteger(n.Text)
                 Case "54B3"
                     'Constrained
-                    pixelWidth = GetInteger(n.Text)
+                    aspectRatioType = GetInteger(n.Text)
                 Case "54AA"
                     'Pixel Crop Bottom
                     cropBottom = GetInteger(n.Text)
@@ -757,8 +755,8 @@ Public Class Validation
             End If
         End If
 
-        ' pixelWidth holds the 54B3 value. When it is 0, any nonzero crop is reported.
-        If pixelWidth = 0 Then
+        ' When the AspectRatioType (54B3) is 0, any nonzero crop is reported.
+        If aspectRatioType = 0 Then
             If cropBottom <> 0 Then
                 LogViolation("Video track has unconstrained aspect ration and a bottom crop of " & cropBottom, MsgType.ErrorMsg)
             End If
