@@ -441,9 +441,9 @@ Public Class Validation
                         LogViolation(ch.Text & " not valid for SeekPosition", MsgType.ErrorMsg)
                         Continue For
                     End If
-                    ' In hex mode the value is read from 4 characters past "=", skipping "= 0x".
-                    ' In decimal mode only "= " is skipped.
-                    If displayHex Then
+                    ' A value written in hex ("= 0X...") is read from 4 characters past "=",
+                    ' otherwise only "= " is skipped.
+                    If ch.Text.Substring(j + 2).StartsWith("0X") Then
                         pLocText = ch.Text.Substring(j + 4)
                         If Not Long.TryParse(pLocText, NumberStyles.HexNumber, Nothing, pLoc) Then
                             LogViolation(ch.Text & " has an invalid position", MsgType.ErrorMsg)
@@ -555,8 +555,8 @@ Public Class Validation
     End Sub
 
     ''' <summary>
-    ''' In hex mode the size is read from "size(0x" onward (7 characters), otherwise from "size(" (5
-    ''' characters). For example, "size(0x1F)" adds 31. A missing ')' is logged, but the void is
+    ''' A size written in hex is read from "size(0X" onward (7 characters), otherwise from "size(" (5
+    ''' characters). For example, "size(0X1F)" adds 31. A missing ')' is logged, but the void is
     ''' still counted with 0 bytes.
     ''' </summary>
     Private Sub TallyVoids(ByVal tn As TreeNode)
@@ -568,7 +568,7 @@ Public Class Validation
         End If
         Dim remainder As String
         Dim voidSize As Long
-        If displayHex Then
+        If tn.Text.Substring(loc + 5).StartsWith("0X") Then
             remainder = tn.Text.Substring(loc + 7)
             loc = remainder.IndexOf(")")
             If loc = -1 Then
@@ -887,7 +887,7 @@ Public Class Validation
         End If
         tnText = tnText.Substring(0, i).Trim
 
-        If displayHex Then
+        If tnText.StartsWith("0X") Then
             ' The "0X" before the hex digits is dropped, as GetLong does.
             Long.TryParse(tnText.Substring(2), NumberStyles.HexNumber, Nothing, address)
         Else
@@ -902,10 +902,10 @@ Public Class Validation
     End Function
 
     ''' <summary>
-    ''' Returns -1 on failure. In hex mode the first two characters are dropped first.
+    ''' Returns -1 on failure. A value written in hex has its "0X" dropped first.
     ''' </summary>
     Private Function GetLong(ByVal s As String) As Long
-        If displayHex Then
+        If s.StartsWith("0X") Then
             s = s.Substring(2)
             If Not Long.TryParse(s, NumberStyles.HexNumber, Nothing, GetLong) Then
                 GetLong = -1
@@ -918,8 +918,8 @@ Public Class Validation
     End Function
 
     ''' <summary>
-    ''' Returns -1 on a missing " = " or an unparseable value. In hex mode the first two characters
-    ''' ("0x") are dropped. For example, "= 0x04" gives 4.
+    ''' Returns -1 on a missing " = " or an unparseable value. A value written in hex has its first two
+    ''' characters ("0X") dropped. For example, "= 0X4" gives 4.
     ''' </summary>
     Private Function GetInteger(ByVal s As String) As Integer
         Dim i As Integer
@@ -929,7 +929,7 @@ Public Class Validation
             GetInteger = -1
         Else
             s = s.Substring(i + 3)
-            If displayHex Then
+            If s.StartsWith("0X") Then
                 s = s.Substring(2)
                 If Not Integer.TryParse(s, NumberStyles.HexNumber, Nothing, GetInteger) Then
                     GetInteger = -1

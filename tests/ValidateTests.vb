@@ -47,6 +47,13 @@ Public Class ValidateTests
                 Dim hexLines = Validate()
                 Ui.Click("mnuDisplayHex_Click")
                 Assert.Equal(lines, hexLines)
+
+                ' Display in Hex after a decimal read writes offsets and sizes in hex, values as read: the same list.
+                Ui.OpenCopy("sample.mkv")
+                Ui.Click("mnuDisplayHex_Click")
+                Dim mixedLines = Validate()
+                Ui.Click("mnuDisplayHex_Click")
+                Assert.Equal(lines, mixedLines)
             End Sub)
     End Sub
 
